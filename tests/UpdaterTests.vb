@@ -1,0 +1,125 @@
+' The updater's jobs, each through form1 as the program joins it; one class, so they run one at a time
+' (the update tests change the working folder).
+Public Class UpdaterTests
+
+    ' Answers every HTTP request on 127.0.0.1:port with body, as a site or as a proxy would, until stopped.
+    Private Shared Function Serve(body As Byte(), ByRef port As Integer) As Sockets.TcpListener
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Dim serving As New Threading.Thread(
+            Sub()
+                Try
+                    Do
+                        Using client = listener.AcceptTcpClient(), stream = client.GetStream()
+                            Dim request As New StreamReader(stream)
+                            While request.ReadLine() <> ""
+                            End While
+                            Dim head = Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & body.Length & vbCrLf & vbCrLf)
+                            stream.Write(head, 0, head.Length)
+                            stream.Write(body, 0, body.Length)
+                        End Using
+                    Loop
+                Catch
+                End Try
+            End Sub)
+        serving.IsBackground = True
+        serving.Start()
+        Return listener
+    End Function
+
+    <Fact>
+    Public Sub StartOpensTheUpdateWindowAndKeepsRunning()
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "gengxin.exe")
+        Using updater = Process.Start(New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False})
+            Try
+                Assert.False(updater.WaitForExit(5000), "the updater ended at once")
+            Finally
+                If Not updater.HasExited Then updater.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LobdotcnBReadsTheTextAtAnAddressOrSaysError()
+        Dim port As Integer
+        Dim listener = Serve(Text.Encoding.UTF8.GetBytes("version 2.1"), port)
+        Try
+            Using form As New gengxin.form1()
+                Assert.Equal("version 2.1", form.lobdotcnB("http://127.0.0.1:" & port & "/ver.txt"))
+                listener.Stop()
+                Assert.Equal("错误", form.lobdotcnB("http://127.0.0.1:" & port & "/ver.txt"))
+            End Using
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
+    ' The name of the program being updated, from the form's title 【name】.
+    Private Shared Function UpdatedProgram(form As Form) As String
+        Return form.Text.Split("【"c, "】"c)(1)
+    End Function
+
+    ' Clicks "开始更新" on a new form1 working in a new temp folder, with a local proxy serving newVersion,
+    ' and pumps messages until the updater closes itself. Returns the form's log, each text it showed.
+    Private Shared Function RunUpdate(newVersion As Byte(), Optional beforeClick As Action(Of String) = Nothing) As String
+        Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Dim port As Integer
+        Dim proxy = Serve(newVersion, port)
+        Dim savedProxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port)
+        Dim log As New Text.StringBuilder()
+        Try
+            Dim form As New gengxin.form1()
+            Dim textBox = form.Controls.Find("TextBox1", True)(0)
+            AddHandler textBox.TextChanged, Sub() log.AppendLine(textBox.Text)
+            form.Show()
+            If beforeClick IsNot Nothing Then beforeClick(UpdatedProgram(form))
+            CType(form.Controls.Find("Button2", True)(0), Button).PerformClick()
+            Dim watch = Stopwatch.StartNew()
+            While Not form.IsDisposed AndAlso watch.ElapsedMilliseconds < 30000
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.True(form.IsDisposed, "the updater did not close: " & log.ToString())
+        Finally
+            WebRequest.DefaultWebProxy = savedProxy
+            proxy.Stop()
+        End Try
+        Return log.ToString()
+    End Function
+
+    <Fact>
+    Public Sub UpdateDownloadsTheNewVersionAndCloses()
+        Dim newVersion = Text.Encoding.ASCII.GetBytes("new version of the program")
+        Dim log = RunUpdate(newVersion)
+        Assert.Contains("下载数据完成..", log)
+        Dim name = Directory.GetFiles(Environment.CurrentDirectory).Single()
+        Assert.Equal(newVersion, File.ReadAllBytes(name))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateEndsTheOldProgramFirst()
+        Dim stubs = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin"))
+        Dim savedPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", stubs & ":" & savedPath)
+        Dim oldProgram As Process = Nothing
+        Try
+            Dim newVersion = Text.Encoding.ASCII.GetBytes("new version of the program")
+            RunUpdate(newVersion,
+                Sub(name)
+                    Dim copy = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), name & ".exe")
+                    Directory.CreateDirectory(Path.GetDirectoryName(copy))
+                    File.Copy("/bin/sleep", copy)
+                    oldProgram = Process.Start(New ProcessStartInfo(copy, "600") With {.UseShellExecute = False})
+                End Sub)
+            Assert.True(oldProgram.HasExited, "the old program is still running")
+            Assert.Equal(newVersion, File.ReadAllBytes(Directory.GetFiles(Environment.CurrentDirectory).Single()))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", savedPath)
+            If oldProgram IsNot Nothing AndAlso Not oldProgram.HasExited Then oldProgram.Kill()
+        End Try
+    End Sub
+End Class
