@@ -60,9 +60,11 @@ Public Class UpdaterTests
         Return form.Text.Split("【"c, "】"c)(1)
     End Function
 
-    ' Clicks "开始更新" on a new form1 working in a new temp folder, with a local proxy serving newVersion,
-    ' and pumps messages until the updater closes itself. Returns the form's log, each text it showed.
-    Private Shared Function RunUpdate(newVersion As Byte(), Optional beforeClick As Action(Of String) = Nothing) As String
+    ' Clicks "开始更新" on a new form1 working in a new temp folder, with a local proxy serving a new version,
+    ' pumps messages until the updater closes itself and checks that the folder holds exactly that version.
+    ' Returns the form's log, each text it showed.
+    Private Shared Function RunUpdate(Optional beforeClick As Action(Of String) = Nothing) As String
+        Dim newVersion = Text.Encoding.ASCII.GetBytes("new version of the program")
         Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
         Environment.CurrentDirectory = folder
@@ -88,16 +90,13 @@ Public Class UpdaterTests
             WebRequest.DefaultWebProxy = savedProxy
             proxy.Stop()
         End Try
+        Assert.Equal(newVersion, File.ReadAllBytes(Directory.GetFiles(folder).Single()))
         Return log.ToString()
     End Function
 
     <Fact>
     Public Sub UpdateDownloadsTheNewVersionAndCloses()
-        Dim newVersion = Text.Encoding.ASCII.GetBytes("new version of the program")
-        Dim log = RunUpdate(newVersion)
-        Assert.Contains("下载数据完成..", log)
-        Dim name = Directory.GetFiles(Environment.CurrentDirectory).Single()
-        Assert.Equal(newVersion, File.ReadAllBytes(name))
+        Assert.Contains("下载数据完成..", RunUpdate())
     End Sub
 
     <Fact>
@@ -107,8 +106,7 @@ Public Class UpdaterTests
         Environment.SetEnvironmentVariable("PATH", stubs & ":" & savedPath)
         Dim oldProgram As Process = Nothing
         Try
-            Dim newVersion = Text.Encoding.ASCII.GetBytes("new version of the program")
-            RunUpdate(newVersion,
+            RunUpdate(
                 Sub(name)
                     Dim copy = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), name & ".exe")
                     Directory.CreateDirectory(Path.GetDirectoryName(copy))
@@ -116,7 +114,6 @@ Public Class UpdaterTests
                     oldProgram = Process.Start(New ProcessStartInfo(copy, "600") With {.UseShellExecute = False})
                 End Sub)
             Assert.True(oldProgram.HasExited, "the old program is still running")
-            Assert.Equal(newVersion, File.ReadAllBytes(Directory.GetFiles(Environment.CurrentDirectory).Single()))
         Finally
             Environment.SetEnvironmentVariable("PATH", savedPath)
             If oldProgram IsNot Nothing AndAlso Not oldProgram.HasExited Then oldProgram.Kill()
