@@ -9,12 +9,14 @@ Public Class form1
 
     Public Function lobdotcnB(ByVal url As String)
         Try
-            Dim WebClientB As New Net.WebClient
-            Dim obj As New IO.StreamReader(WebClientB.OpenRead(url), System.Text.Encoding.[Default])
-            Dim tempstr As String = obj.ReadToEnd
+            Using WebClientB As New Net.WebClient
+                Using obj As New IO.StreamReader(WebClientB.OpenRead(url), System.Text.Encoding.[Default])
+                    Dim tempstr As String = obj.ReadToEnd
 
-            lobdotcnB = tempstr
-            obj.Close()
+                    lobdotcnB = tempstr
+                    obj.Close()
+                End Using
+            End Using
         Catch
             Return "错误"
         End Try
@@ -43,8 +45,10 @@ Public Class form1
     End Sub
     Private Sub myWebclient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles myWebclient.DownloadProgressChanged
 
-        ProgressBar1.Maximum = e.TotalBytesToReceive
-        ProgressBar1.Value = e.BytesReceived
+        If e.TotalBytesToReceive > 0 Then
+            ProgressBar1.Maximum = e.TotalBytesToReceive
+            ProgressBar1.Value = e.BytesReceived
+        End If
         ReceiveBytes = e.BytesReceived
         TotalBytes = e.TotalBytesToReceive
         Progress = e.ProgressPercentage
@@ -75,13 +79,19 @@ Public Class form1
             TextBox1.Text = "开始获取远程数据..." & vbNewLine & TextBox1.Text
             TextBox1.Text = "下载数据开始.." & vbNewLine & TextBox1.Text
 
-            xiazai1("http://www.toolsite.example/rjht/qiangzhu/qiangzhu.exe", "草根域名抢注工具.exe")
+            xiazai1("https://www.toolsite.example/rjht/qiangzhu/qiangzhu.exe", "草根域名抢注工具.exe")
 
         Catch
             TextBox1.Text = "b获取远程失败，请重启软件，再次测试【一般是您网络速度问题或官网www.toolsite.example打开错误】.."
         End Try
     End Sub
     Private WithEvents myWebclient As WebClient
+
+    Private Sub myWebclient_DownloadFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles myWebclient.DownloadFileCompleted
+        If e.Error IsNot Nothing Then
+            TextBox1.Text = "下载错误，请重启软件【再次测试，一般是网络速度问题或官网www.toolsite.example打开错误】.."
+        End If
+    End Sub
 
     Private Sub xiazai1(ByVal url As String, ByVal weizhi As String)
         Try
