@@ -11,9 +11,7 @@ Public Class form1
         Try
             Using WebClientB As New Net.WebClient
                 Using obj As New IO.StreamReader(WebClientB.OpenRead(url), System.Text.Encoding.[Default])
-                    Dim tempstr As String = obj.ReadToEnd
-
-                    lobdotcnB = tempstr
+                    lobdotcnB = obj.ReadToEnd
                     obj.Close()
                 End Using
             End Using
@@ -96,16 +94,12 @@ Public Class form1
     Private Sub xiazai1(ByVal url As String, ByVal weizhi As String)
         Try
             If panduanyunxing() = 0 Then
-                Dim timeout As Integer = 1000
-
 
                 TextBox1.Text = "下载中，请稍等.." & vbNewLine & TextBox1.Text
 
 
-                Dim serverpath As String = url
-                Dim filename As String = weizhi
                 myWebclient = New WebClient
-                myWebclient.DownloadFileAsync(New Uri(serverpath), filename)
+                myWebclient.DownloadFileAsync(New Uri(url), weizhi)
 
                 Timer1.Enabled = True
             Else
