@@ -10,7 +10,7 @@ Public Class form1
     Public Function lobdotcnB(ByVal url As String)
         Try
             Using WebClientB As New Net.WebClient
-                Using obj As New IO.StreamReader(WebClientB.OpenRead(url), System.Text.Encoding.[Default])
+                Using obj As New IO.StreamReader(WebClientB.OpenRead(url), System.Text.Encoding.Default)
                     lobdotcnB = obj.ReadToEnd
                     obj.Close()
                 End Using
